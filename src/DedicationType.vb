@@ -1,0 +1,4 @@
+Public Enum DedicationType
+    Comment
+    Commit
+End Enum

@@ -1,0 +1,4 @@
+Public Interface IDeployEvent
+	Property StartTime As Date
+	ReadOnly Property EventName As String
+End Interface

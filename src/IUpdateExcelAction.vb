@@ -1,0 +1,8 @@
+Imports System.IO
+Imports Sydadex.Sql
+
+<SDL("UPDATE EXCEL"), Category("Programación")>
+Friend Interface IUpdateExcelAction
+	Inherits IExcelAction
+	Property File As FileInfo
+End Interface
