@@ -1,0 +1,4 @@
+Namespace Amazon.Placeholder
+    Friend Module Placeholder
+    End Module
+End Namespace

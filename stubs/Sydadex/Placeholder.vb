@@ -1,0 +1,4 @@
+Namespace Sydadex.Common
+    Friend Module Placeholder
+    End Module
+End Namespace
