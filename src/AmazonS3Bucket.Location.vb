@@ -10,11 +10,11 @@ Partial Public Class AmazonS3DirectoryLocation : Inherits AmazonS3LocationBase :
 
 End Class
 
-Partial Public Class AmazonS3FileLocation : Inherits AmazonS3LocationBase : Implements IFileLocation
+Partial Public Class AmazonS3FileLocation : Inherits FileLocation : Implements IFileLocation
     Public Sub New()
     End Sub
     Public Sub New(ByVal bucket As AmazonS3Bucket, ByVal path As String)
-        MyBase.New(bucket, path)
+        Initialize(bucket, path)
     End Sub
 
 

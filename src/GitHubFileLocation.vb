@@ -6,7 +6,7 @@ Imports Sydadex.Sql
 Imports LibGit2Sharp
 Imports Octokit
 Imports Sydadex.Common.CustomProtocols
-<SDL("GITHUB LOCATION"), MarkAttribute(gitHubLocation)>
+<SDL("GITHUB LOCATION"), MarkAttribute(github)>
 Public Class GitHubFileLocation
 
     Inherits FileLocation

@@ -6,12 +6,12 @@ Imports Crono.Sql
 ''' Shared entry points for GitHub's GraphQL endpoint. Each call posts one query synchronously and
 ''' returns the parsed JSON response.
 ''' </summary>
-Public MustInherit Class GithubGraphQL
+Partial Public MustInherit Class GithubGraphQL
     Implements IStatic
 
     Private Shared Assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
-    Public Shared ReadOnly GithubUrl As Uri = "https://api.github.com/graphql".ToUri
+    Public Shared ReadOnly GithubUrl As Uri = New Uri(GitHubToken.ApiUrl, "graphql")
 
     ''' <summary>
     ''' Only the last 100 discussions are fetched, with up to 10 labels each, and there is no
@@ -176,7 +176,7 @@ Public MustInherit Class GithubGraphQL
     ''' <summary>
     ''' Property names must match the query's variable names, e.g. Owner for $Owner.
     ''' </summary>
-    Public Class Variables
+    Partial Public Class Variables
         Public Property Repo As String
         Public Property Owner As String
         Public Property CategoryId As String

@@ -29,7 +29,7 @@ Public Class GithubIssuesSydadexView
 		Dim data As New List(Of Dictionary(Of String, Object))
 		Dim repo = Repository()
 
-		context.Logger.WriteLine(String.Format(Language.Literals.GettingIssuesOfParameterParenthesesWithOctokit, repo.FullName))
+		context.Logger.WriteLine(String.Format(Sydadex.Common.Language.Literals.GettingIssuesOfParameterParenthesesWithOctokit, repo.FullName))
 
 		' Issues of every state are read. Limit counts issues before the Since check.
 		For Each item In repo.GetIssues(ItemStateFilter.All).Take(Limit)
@@ -59,7 +59,7 @@ Public Class GithubIssuesSydadexView
 		Next
 
 		' The count is the number of rows kept, not the number of issues fetched.
-		context.Logger.WriteLine(String.Format(Language.Literals.ObtainedParameterIssues, data.Count))
+		context.Logger.WriteLine(String.Format(Sydadex.Common.Language.Literals.ObtainedParameterIssues, data.Count))
 
 		Return data.ToDataTable()
 	End Function

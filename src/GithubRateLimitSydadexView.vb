@@ -9,7 +9,7 @@ Public Class GithubRateLimitSydadexView
 
 	Public Overrides Function Table(context As ISharedContext) As DataTable
 		Dim httpOptions As New HttpClientOptions
-		Dim location As UriLocation = "https://api.github.com/rate_limit".ToUri.ToFileLocation
+		Dim location As UriLocation = New Uri(GitHubToken.ApiUrl, "rate_limit").ToFileLocation
 		Dim token = Config.GitHubToken.Token
 		' The Authorization header is set only when a token exists; otherwise the request goes out
 		' unauthenticated.

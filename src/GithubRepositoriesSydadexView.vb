@@ -17,7 +17,7 @@ Public Class GithubRepositoriesSydadexView
 		Dim token As GitHubToken = Config.GitHubToken
 		Dim rows As New List(Of Dictionary(Of String, Object))
 
-		context.Logger.WriteLine(Language.Literals.GettingRepositoryListParenthesesWithOctokit)
+		context.Logger.WriteLine(Sydadex.Common.Language.Literals.GettingRepositoryListParenthesesWithOctokit)
 		Dim client = token.OctokitClient
 		For Each item In client.GetAllRepositories()
 			rows.Add(New Dictionary(Of String, Object) From {

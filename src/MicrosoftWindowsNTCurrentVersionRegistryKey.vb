@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 ''' The Key constant is also the attribute's argument, so both always name the same subkey.
 ''' ProductName is read as a plain string.
 ''' </summary>
-<Registry(RegistryHive.LocalMachine, Key)>
+<Registry(RegistryHive.LocalMachine, MicrosoftWindowsNTCurrentVersionRegistryKey.Key)>
 Public Class MicrosoftWindowsNTCurrentVersionRegistryKey
     Inherits RegisterKey(Of MicrosoftWindowsNTCurrentVersionRegistryKey)
 

@@ -132,7 +132,7 @@ Public MustInherit Class RegisterKey(Of T)
             result = fromKey.TryToFileInfo()
 
         Else
-            result = fromKey.TryCronoDeserializeOf(propertyType)
+            result = fromKey.TrySydadexDeserializeOf(propertyType)
         End If
 
         Return result
@@ -152,7 +152,7 @@ Public MustInherit Class RegisterKey(Of T)
         ElseIf TypeOf value Is System.IO.FileSystemInfo Then
             newValue = DirectCast(value, System.IO.FileSystemInfo).FullName
         Else
-            newValue = CronoSerialize(value).EmptyIfNull
+            newValue = SydadexSerialize(value).EmptyIfNull
         End If
         Const Kind = RegistryValueKind.String
         ' Registry.SetValue creates the key when it does not exist.

@@ -61,7 +61,7 @@ Public Class SimpleEmailClient
         ' at this call.
         message.Body = builder.ToMessageBody()
 
-        Using ms As New IO.MemoryStream
+        Using ms As New System.IO.MemoryStream
             message.WriteTo(ms)
             Dim request As New Amazon.SimpleEmail.Model.SendRawEmailRequest With {.RawMessage = New RawMessage(ms)}
             ' Waiting inside the Using keeps the stream open until the request has finished.
@@ -105,7 +105,7 @@ Public Class SimpleEmailClient
         Dim attachments = message.Attachments.EmptyIfNull().Select(Function(fi) fi.Name).ToList
         If attachments.Count = 0 Then Return Nothing
 
-        Dim messageBuilder As New Text.StringBuilder
+        Dim messageBuilder As New System.Text.StringBuilder
         messageBuilder.AppendLine()
         messageBuilder.AppendLine("---------")
         If attachments.Count = 1 Then

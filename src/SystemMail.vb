@@ -83,7 +83,7 @@ Public Class SystemMail
     ''' </summary>
     Public Sub TrySendMessageCrono(subject As String, body As String, Optional ex As Exception = Nothing) Implements ISystemMail.TrySendMessageCrono
         Try
-            Dim sb As New Text.StringBuilder
+            Dim sb As New System.Text.StringBuilder
             sb.AppendLine(body)
             If ex IsNot Nothing Then
                 sb.AppendLine()

@@ -20,6 +20,7 @@ Public Class Translate
         Return New TranslationClientImpl(
             New TranslateService(New BaseClientService.Initializer() With
             {
+                .BaseUri = Environment.GetEnvironmentVariable("GOOGLE_TRANSLATE_URL"),
                 .ApplicationName = "Sydadex Translate",
                 .ApiKey = apiKey
             }), TranslationModel.ServiceDefault)

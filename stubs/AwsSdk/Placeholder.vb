@@ -1,4 +1,0 @@
-Namespace Amazon.Placeholder
-    Friend Module Placeholder
-    End Module
-End Namespace
