@@ -36,9 +36,8 @@ Public Class DirectoryFilesSydadexView
          If(AllDirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)
 
         For Each currentFile In baseDirectory.GetFiles(Pattern, search)
-            ' This skips files inside a .git folder and files named .git. Only backslash
-            ' separators are matched.
-            If Not currentFile.FullName.Contains("\.git\") AndAlso Not currentFile.Name = ".git" Then
+            ' This skips files inside a .git folder and files named .git.
+            If Not currentFile.FullName.Contains($"{Path.DirectorySeparatorChar}.git{Path.DirectorySeparatorChar}") AndAlso Not currentFile.Name = ".git" Then
                 Dim relativePath = baseDirectory.RelativePath(currentFile)
                 ' Level is the number of path segments minus one. For example, a relative path
                 ' with two segments gives 1.

@@ -132,22 +132,17 @@ Public Module GraphQL
     Function IssueG(e As JsonObject, i As JsonObject) As JsonObject
         Dim r = Gh(IssueJ(e, i), "Issue")
         r("comments") = Arr(Comments(e, i).Select(Function(c) Gh(c, "IssueComment")))
-        For Each c In r("comments").AsArray : c("issue") = O("id", r("id"), "databaseId", r("databaseId"), "number", r("number"), "url", r("url")) : Next
         Return r
     End Function
 
     Function DiscussionG(e As JsonObject, d As JsonObject) As JsonObject
         Dim full = Str(e, "owner") & "/" & Str(e, "name"), n = Str(d, "number"), cat = If(Str(d("category"), "name"), If(Str(d, "category"), "General"))
-        Dim rest = O("id", Stable($"{full}/discussions/{n}"), "node_id", NodeId("D", $"{full}/discussions/{n}"), "number", d("number"), "title", "", "body", "",
+        Dim rest = O("id", Stable($"{full}/discussions/{n}"), "node_id", $"D_{full}/discussions/{n}", "number", d("number"), "title", "", "body", "",
                      "html_url", $"{Base}{full}/discussions/{n}", "user", UserJ(Str(d, "user")), "labels", Arr(If(d("labels")?.AsArray, New JsonArray).Select(AddressOf LabelJ)),
-                     "category", O("node_id", NodeId("DIC", cat), "name", cat, "slug", cat.ToLower.Replace(" ", "-"), "description", Nothing),
+                     "category", O("node_id", "DIC_" & cat, "name", cat, "slug", cat.ToLower.Replace(" ", "-"), "description", Nothing),
                      "closed", False, "closed_at", Nothing, "locked", False, "created_at", Nothing, "updated_at", Nothing)
-        For Each kv In d.Where(Function(x) Not {"user", "labels", "category", "comments"}.Contains(x.Key))
-            rest(kv.Key) = kv.Value?.DeepClone
-        Next
-        For Each kv In If(TryCast(d("category"), JsonObject), New JsonObject) : rest("category")(kv.Key) = kv.Value?.DeepClone : Next
-        Dim r = Gh(rest, "Discussion")
-        r("comments") = Arr(Comments(e, d).Select(Function(c) Gh(c, "DiscussionComment")))
-        Return r
+        Overlay(rest, d, "user", "labels", "category")
+        Overlay(rest("category"), TryCast(d("category"), JsonObject))
+        Return Gh(rest, "Discussion")
     End Function
 End Module

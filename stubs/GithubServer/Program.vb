@@ -55,7 +55,7 @@ Public Module Server
                 Dim input = If(text = "", New JsonObject, JsonNode.Parse(text))
                 If s(0) = "rate_limit" Then
                     Dim all As New JsonObject
-                    For Each k In {"core", "search", "graphql"}.Union(If(Db("rate_limit")?.AsObject.Select(Function(x) x.Key), Array.Empty(Of String)))
+                    For Each k In {"core", "graphql"}.Union(If(Db("rate_limit")?.AsObject.Select(Function(x) x.Key), Array.Empty(Of String)))
                         all(k) = Rate(k)
                     Next
                     body = O("resources", all, "rate", all("core"))
@@ -69,7 +69,7 @@ Public Module Server
                     Throw NotFound()
                 End If
             Catch e As ApiError
-                status = e.Status : body = O("message", e.Message, "documentation_url", "https://docs.github.com/rest")
+                status = e.Status : body = O("message", e.Message)
             Catch e As Exception
                 status = 500 : body = O("message", e.Message)
             End Try
@@ -93,7 +93,6 @@ Public Module Server
                 Dim issue = all.FirstOrDefault(Function(i) Str(i, "number") = s(1))
                 If issue Is Nothing Then Throw NotFound()
                 If s.Length = 2 Then Return IssueJ(e, issue)
-                If s(2) = "comments" Then Return Page(Comments(e, issue), q)
         End Select
         Using g = Git(e)
             Select Case s(0) & If(s.Length > 1, "/" & s(1), "") & If(verb = "GET", "", " " & verb)
@@ -103,9 +102,8 @@ Public Module Server
                 Case "commits"
                     Dim tip = If(q("sha") Is Nothing, g.Head.Tip, Find(Of Commit)(g, q("sha")))
                     If tip Is Nothing Then Throw New ApiError(409, "Git Repository is empty.")
-                    Dim after = AsDate(q("since")), before = AsDate(q("until"))
-                    Return Page(g.Commits.QueryBy(New CommitFilter With {.IncludeReachableFrom = tip, .SortBy = CommitSortStrategies.Time}).Where(
-                        Function(c) (after Is Nothing OrElse c.Committer.When >= after) AndAlso (before Is Nothing OrElse c.Committer.When <= before)).Select(Function(c) CommitJ(u, c)), q)
+                    Return Page(g.Commits.QueryBy(New CommitFilter With {.IncludeReachableFrom = tip, .SortBy = CommitSortStrategies.Time}).Select(
+                        Function(c) O("sha", c.Sha, "url", u & "commits/" & c.Sha, "commit", GitCommitJ(u, c), "parents", Arr(c.Parents.Select(Function(p) O("sha", p.Sha, "url", u & "commits/" & p.Sha))))), q)
                 Case "git/blobs"
                     Dim b = Find(Of Blob)(g, tail)
                     Return O("sha", b.Sha, "size", b.Size, "url", u & "git/blobs/" & b.Sha, "content", Base64(b), "encoding", "base64")
@@ -117,14 +115,7 @@ Public Module Server
                 Case "git/trees POST"
                     Dim td = If(input("base_tree") Is Nothing, New TreeDefinition, TreeDefinition.From(Find(Of Tree)(g, Str(input, "base_tree") & "^{tree}")))
                     For Each item In input("tree").AsArray
-                        Dim p = Str(item, "path"), mode = CType(Convert.ToInt32(If(Str(item, "mode"), "100644"), 8), Mode)
-                        If item("content") IsNot Nothing Then
-                            td.Add(p, NewBlob(g, Encoding.UTF8.GetBytes(Str(item, "content"))), mode)
-                        ElseIf item("sha") Is Nothing Then
-                            td.Remove(p)
-                        Else
-                            td.Add(p, Find(Of Blob)(g, Str(item, "sha")), mode)
-                        End If
+                        td.Add(Str(item, "path"), Find(Of Blob)(g, Str(item, "sha")), CType(Convert.ToInt32(If(Str(item, "mode"), "100644"), 8), Mode))
                     Next
                     status = 201 : Return TreeJ(u, g.ObjectDatabase.CreateTree(td), False)
                 Case "git/commits"
@@ -178,9 +169,9 @@ Public Module Server
     End Function
 
     Function Issues(list As IEnumerable(Of JsonObject), q As Query) As IEnumerable(Of JsonObject)
-        Dim state = If(q("state"), "open"), since = AsDate(q("since")), sort = If(q("sort"), "created")
-        list = list.Where(Function(i) (state = "all" OrElse If(Str(i, "state"), "open") = state) AndAlso (since Is Nothing OrElse AsDate(Str(i, "updated_at")) >= since))
-        Dim key As Func(Of JsonObject, Object) = Function(i) If(sort = "comments", i("comments")?.AsArray.Count, AsDate(Str(i, sort & "_at")))
+        Dim state = If(q("state"), "open"), sort = If(q("sort"), "created")
+        list = list.Where(Function(i) state = "all" OrElse If(Str(i, "state"), "open") = state)
+        Dim key = Function(i As JsonObject) AsDate(Str(i, sort & "_at"))
         Return If(q("direction") = "asc", list.OrderBy(key), list.OrderByDescending(key))
     End Function
 
@@ -228,22 +219,20 @@ Public Module Server
         Return h
     End Function
 
-    Public Function NodeId(kind$, key$) As String
-        Return kind & "_" & Convert.ToBase64String(Encoding.UTF8.GetBytes(key)).TrimEnd("="c)
+    ' The stored fields of src over the defaults in r, but those named in skip.
+    Public Function Overlay(r As JsonNode, src As JsonNode, ParamArray skip() As String) As JsonObject
+        For Each kv In If(TryCast(src, JsonObject), New JsonObject).Where(Function(x) Not skip.Contains(x.Key))
+            r(kv.Key) = kv.Value?.DeepClone
+        Next
+        Return r
     End Function
 
     Function NotFound() As ApiError
         Return New ApiError(404, "Not Found")
     End Function
 
-    ' The repositories of github.json, then those that only have a bare repository in the data folder.
-    Function Entries() As List(Of JsonObject)
-        Dim list = If(Db("repositories")?.AsArray.Select(Function(n) n.AsObject).ToList, New List(Of JsonObject))
-        For Each bare In IO.Directory.GetDirectories(Data).SelectMany(Function(d) IO.Directory.GetDirectories(d, "*.git"))
-            Dim owner = IO.Path.GetFileName(IO.Path.GetDirectoryName(bare)), name = IO.Path.GetFileNameWithoutExtension(bare)
-            If Not list.Any(Function(x) Str(x, "owner").ToLower = owner.ToLower AndAlso Str(x, "name").ToLower = name.ToLower) Then list.Add(O("owner", owner, "name", name))
-        Next
-        Return list
+    Function Entries() As IEnumerable(Of JsonObject)
+        Return If(Db("repositories")?.AsArray.Select(Function(n) n.AsObject), Array.Empty(Of JsonObject))
     End Function
 
     Function Visible(e As JsonObject) As Boolean
@@ -292,11 +281,8 @@ Public Module Server
 
     Public Function UserJ(login$) As JsonObject
         If login Is Nothing Then Return Nothing
-        Dim r = O("login", login, "id", Stable(login), "node_id", NodeId("U", login), "avatar_url", $"{Base}avatars/{login}", "html_url", Base & login, "type", "User", "name", login)
-        For Each kv In If(Db("users")?.AsArray.FirstOrDefault(Function(x) Str(x, "login") = login)?.AsObject, New JsonObject)
-            r(kv.Key) = kv.Value?.DeepClone
-        Next
-        Return r
+        Dim r = O("login", login, "id", Stable(login), "node_id", "U_" & login, "avatar_url", $"{Base}avatars/{login}", "type", "User", "name", login)
+        Return Overlay(r, Db("users")?.AsArray.FirstOrDefault(Function(x) Str(x, "login") = login))
     End Function
 
     Function Sig(n As JsonNode) As Signature
@@ -307,15 +293,15 @@ Public Module Server
     ' Limits and reset from github.json (GitHub's own limits when absent); what this server answered counts as used.
     Public Function Rate(k$) As JsonObject
         Dim r = If(Db("rate_limit")?(k)?.AsObject, New JsonObject)
-        Dim limit = If(r("limit")?.GetValue(Of Integer), If(Token Is Nothing, If(k = "core", 60, If(k = "search", 10, 0)), If(k = "search", 30, 5000)))
+        Dim limit = If(r("limit")?.GetValue(Of Integer), If(Token Is Nothing, 60, 5000))
         Dim count = If(r("used")?.GetValue(Of Integer), 0) + Used.GetValueOrDefault(k)
         Return O("limit", limit, "used", count, "remaining", Math.Max(0, limit - count), "reset", If(r("reset")?.GetValue(Of Long), (DateTimeOffset.UtcNow.ToUnixTimeSeconds \ 3600 + 1) * 3600))
     End Function
 
     Public Function RepoJ(e As JsonObject) As JsonObject
         Dim full = Str(e, "owner") & "/" & Str(e, "name"), path = GitPath(e)
-        Dim r = O("id", Stable(full), "node_id", NodeId("R", full), "name", Str(e, "name"), "full_name", full, "owner", UserJ(Str(e, "owner")), "private", False,
-                  "html_url", Base & full, "url", $"{Base}repos/{full}", "clone_url", path, "description", Nothing, "homepage", Nothing, "language", Nothing, "size", 0,
+        Dim r = O("id", Stable(full), "node_id", "R_" & full, "name", Str(e, "name"), "full_name", full, "owner", UserJ(Str(e, "owner")), "private", False,
+                  "html_url", Base & full, "url", $"{Base}repos/{full}", "size", 0,
                   "default_branch", "main", "has_issues", True, "has_wiki", True, "has_pages", False, "has_discussions", False, "archived", False,
                   "open_issues_count", If(e("issues")?.AsArray.Where(Function(i) If(Str(i, "state"), "open") = "open").Count, 0), "topics", If(e("topics"), New JsonArray),
                   "created_at", DateTimeOffset.UnixEpoch, "updated_at", DateTimeOffset.UnixEpoch)
@@ -327,23 +313,14 @@ Public Module Server
                 If g.Head.Tip IsNot Nothing Then r("updated_at") = DateJ(g.Head.Tip.Committer.When)
             End Using
         End If
-        For Each kv In e.Where(Function(x) Not {"owner", "issues", "discussions", "properties"}.Contains(x.Key))
-            r(kv.Key) = kv.Value?.DeepClone
-        Next
-        Return r
+        Return Overlay(r, e, "owner", "issues", "discussions", "properties")
     End Function
 
     Function GitCommitJ(u$, c As Commit) As JsonObject
         Dim sig = Function(s As Signature) O("name", s.Name, "email", s.Email, "date", s.When)
-        Return O("sha", c.Sha, "node_id", NodeId("C", c.Sha), "url", u & "git/commits/" & c.Sha, "message", c.Message.TrimEnd(ChrW(10)), "author", sig(c.Author),
+        Return O("sha", c.Sha, "node_id", "C_" & c.Sha, "url", u & "git/commits/" & c.Sha, "message", c.Message.TrimEnd(ChrW(10)), "author", sig(c.Author),
                  "committer", sig(c.Committer), "tree", O("sha", c.Tree.Sha, "url", u & "git/trees/" & c.Tree.Sha),
                  "parents", Arr(c.Parents.Select(Function(p) O("sha", p.Sha, "url", u & "git/commits/" & p.Sha))))
-    End Function
-
-    Function CommitJ(u$, c As Commit) As JsonObject
-        Dim byMail = Function(mail$) UserJ(Str(Db("users")?.AsArray.FirstOrDefault(Function(x) Str(x, "email") = mail), "login"))
-        Return O("sha", c.Sha, "node_id", NodeId("C", c.Sha), "url", u & "commits/" & c.Sha, "commit", GitCommitJ(u, c), "author", byMail(c.Author.Email),
-                 "committer", byMail(c.Committer.Email), "parents", Arr(c.Parents.Select(Function(p) O("sha", p.Sha, "url", u & "commits/" & p.Sha))))
     End Function
 
     Function TreeJ(u$, t As Tree, recursive As Boolean) As JsonObject
@@ -368,7 +345,7 @@ Public Module Server
 
     Function ContentJ(u$, x As TreeEntry, ref$, withContent As Boolean) As JsonObject
         Dim blob = TryCast(x.Target, Blob), path = x.Path.Replace("\"c, "/"c)
-        Dim r = O("type", If(blob Is Nothing, If(x.TargetType = TreeEntryTargetType.Tree, "dir", "submodule"), If(x.Mode = Mode.SymbolicLink, "symlink", "file")), "name", x.Name,
+        Dim r = O("type", If(blob Is Nothing, "dir", "file"), "name", x.Name,
                   "path", path, "sha", x.Target.Sha, "size", If(blob?.Size, 0), "url", $"{u}contents/{Uri.EscapeDataString(path).Replace("%2F", "/")}?ref={ref}")
         If withContent Then r("content") = Base64(blob) : r("encoding") = "base64"
         Return r
@@ -376,20 +353,16 @@ Public Module Server
 
     Public Function IssueJ(e As JsonObject, i As JsonObject) As JsonObject
         Dim full = Str(e, "owner") & "/" & Str(e, "name"), n = Str(i, "number")
-        Dim r = O("id", Stable(full & "#" & n), "node_id", NodeId("I", full & "#" & n), "number", i("number"), "url", $"{Base}repos/{full}/issues/{n}", "html_url", $"{Base}{full}/issues/{n}",
+        Dim r = O("id", Stable(full & "#" & n), "node_id", $"I_{full}#{n}", "number", i("number"), "url", $"{Base}repos/{full}/issues/{n}", "html_url", $"{Base}{full}/issues/{n}",
                   "title", "", "body", Nothing, "user", UserJ(Str(i, "user")), "state", "open", "locked", False, "comments", If(i("comments")?.AsArray.Count, 0),
                   "created_at", Nothing, "updated_at", Nothing, "closed_at", Nothing,
                   "labels", Arr(If(i("labels")?.AsArray, New JsonArray).Select(AddressOf LabelJ)))
-        For Each kv In i.Where(Function(x) Not {"user", "labels", "comments"}.Contains(x.Key))
-            r(kv.Key) = kv.Value?.DeepClone
-        Next
-        Return r
+        Return Overlay(r, i, "user", "labels", "comments")
     End Function
 
     Public Function LabelJ(x As JsonNode) As JsonObject
-        Dim name = If(Str(x, "name"), x.ToString), r = O("id", Stable(name), "node_id", NodeId("LA", name), "name", name, "color", "ededed", "description", Nothing)
-        For Each kv In If(TryCast(x, JsonObject), New JsonObject) : r(kv.Key) = kv.Value?.DeepClone : Next
-        Return r
+        Dim name = If(Str(x, "name"), x.ToString), r = O("id", Stable(name), "node_id", "LA_" & name, "name", name, "color", "ededed", "description", Nothing)
+        Return Overlay(r, TryCast(x, JsonObject))
     End Function
 
     ' The comments of an issue or discussion in the REST shape.
@@ -398,12 +371,9 @@ Public Module Server
         Return If(i("comments")?.AsArray, New JsonArray).Select(
             Function(c, k)
                 Dim id = If(Str(c, "id"), Stable($"{full}#{n}/{k}").ToString)
-                Dim r = O("id", CLng(id), "node_id", NodeId("IC", id), "html_url", $"{Base}{full}/issues/{n}#issuecomment-{id}", "body", "", "user", UserJ(Str(c, "user")),
+                Dim r = O("id", CLng(id), "node_id", "IC_" & id, "html_url", $"{Base}{full}/issues/{n}#issuecomment-{id}", "body", "", "user", UserJ(Str(c, "user")),
                           "created_at", Nothing, "updated_at", Nothing)
-                For Each kv In c.AsObject.Where(Function(x) x.Key <> "user")
-                    r(kv.Key) = kv.Value?.DeepClone
-                Next
-                Return r
+                Return Overlay(r, c, "user")
             End Function)
     End Function
 End Module

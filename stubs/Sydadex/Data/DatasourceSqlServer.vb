@@ -21,7 +21,7 @@ Namespace Sydadex.Common
             Public Lifecycle As String = "CREATED"
             Public Info As String = ""
             Public Sub Log(line As String)
-                Info &= line & vbLf
+                Info = If(Info = "", line, Info & vbLf & line)
             End Sub
         End Class
 

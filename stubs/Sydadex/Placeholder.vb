@@ -1,4 +1,0 @@
-Namespace Sydadex.Common
-    Friend Module Placeholder
-    End Module
-End Namespace
