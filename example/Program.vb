@@ -74,7 +74,7 @@ Public Module Program
         End If
         Dim toAt = Array.IndexOf(args, "--to")
         Dim settings = args.Skip(1).Take(If(toAt < 0, args.Length, toAt) - 1)
-        Dim context As New EngineContext()
+        Dim context As New EngineContext() With {.Connection = New DatasourceSqlServer()}
         Dim table = Run(Create(args(0), settings), context)
         If table Is Nothing Then Return 0
         If toAt < 0 Then
