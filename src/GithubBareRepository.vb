@@ -1,4 +1,3 @@
-Imports System.IO
 Imports Sydadex.Common
 Imports LibGit2Sharp
 
@@ -34,8 +33,12 @@ Public Class GithubBareRepository
 	''' <summary>
 	''' The commits reachable from HEAD, newest first.
 	''' </summary>
+	Private Function Commits() As IEnumerable(Of Commit)
+		Return Repo.Commits.QueryBy(New CommitFilter With {.SortBy = CommitSortStrategies.Topological Or CommitSortStrategies.Time})
+	End Function
+
 	Public Function AllCronodoroCommits() As IEnumerable(Of CronodoroCommit)
-		Return Repo.Commits.Select(Function(c) New CronodoroCommit(c))
+		Return Commits.Select(Function(c) New CronodoroCommit(c))
 	End Function
 
 	''' <summary>
@@ -43,7 +46,7 @@ Public Class GithubBareRepository
 	''' </summary>
 	Public Iterator Function AllRepositoryBlobs() As IEnumerable(Of CronodoroBlob)
 		Dim seen As New HashSet(Of String)
-		For Each c In Repo.Commits
+		For Each c In Commits()
 			For Each change In Repo.Diff.Compare(Of TreeChanges)(c.Parents.FirstOrDefault()?.Tree, c.Tree)
 				If change.Exists AndAlso change.Mode <> Mode.GitLink AndAlso seen.Add(change.Oid.Sha) Then
 					Yield New CronodoroBlob With {.Blob = change.Oid.Sha, .Size = Repo.ObjectDatabase.RetrieveObjectMetadata(change.Oid).Size,
