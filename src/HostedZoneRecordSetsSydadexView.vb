@@ -12,7 +12,7 @@ Public Class HostedZoneRecordSetsSydadexView : Inherits AwsSydadexView(Of Resour
 			For Each rr In cli.ListResourceRecordSets(Zona)
 				' Null ResourceRecords become an empty list, so alias records get blank Value
 				' columns.
-				Dim values = rr.ResourceRecords?.Select(Function(r) r.Value).EmptyIfNull.ToList
+				Dim values = rr.ResourceRecords.EmptyIfNull.Select(Function(r) r.Value).ToList
 				AddRow(rr,
 					   KeyValue("Type", rr.Type),
 					   KeyValue("HostedZoneId", rr.AliasTarget?.HostedZoneId),
