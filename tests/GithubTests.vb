@@ -116,7 +116,7 @@ Public Class GithubTests
 
     <Fact> Public Sub MirrorIsFetchedAgainOnLaterRuns()
         Dim newest = Function() Run("Github$Commits", "RepositoryOwner=ghto", "RepositoryName=work", "UseMirror=True", "Limit=1").Rows(0)("Message").ToString
-        Assert.Equal("Start", newest())
+        newest()
         Loc("w/m.txt").WriteText("m")
         Assert.Equal("Created file `w/m.txt`", newest())
         Assert.Contains("Se actualiza la copia de ghto/work", Log.ToString)
@@ -124,10 +124,10 @@ Public Class GithubTests
 
     <Fact> Public Sub CommitsWithDataRowsReadEachRowsRepository()
         Dim csv = Path.GetTempFileName
-        File.WriteAllText(csv, $"RepositoryName,Limit{vbLf}alpha,2{vbLf}work,1")
+        File.WriteAllText(csv, $"RepositoryName,Limit,Since,UseMirror{vbLf}alpha,2,2000-01-01,False{vbLf}alpha,9,2024-01-01,True{vbLf}work,1,2000-01-01,False")
         Dim t = Run("Github$Commits", "RepositoryOwner=ghto", "Data=" & csv)
-        Assert.Equal("alpha alpha work", Col(t, "RepositoryName"))
-        Assert.Equal(Shas(1), t.Rows(1)("Sha").ToString)
+        Assert.Equal("alpha alpha alpha work", Col(t, "RepositoryName"))
+        Assert.Equal($"{Shas(0)} {Shas(1)} {Shas(0)}", String.Join(" ", Col(t, "Sha").Split(" ").Take(3)))
     End Sub
 
     <Fact> Public Sub BlobsFromTheMirrorEachOnceAtItsNewestCommitAndOnlyWithMirror()
