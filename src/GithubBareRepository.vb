@@ -17,16 +17,18 @@ Public Class GithubBareRepository
 	Public Sub New(source As GithubRepository, folder As String, context As EngineContext)
 		Dim options As New FetchOptions
 		If source.Token?.Token IsNot Nothing Then
-			options.CredentialsProvider = Function(url, user, types) New UsernamePasswordCredentials With {.Username = source.Token.Token, .Password = String.Empty}
+			options.CredentialsProvider = Function(address, user, types) New UsernamePasswordCredentials With {.Username = source.Token.Token, .Password = String.Empty}
 		End If
+		Dim url = $"{CloneUrl.TrimEnd("/"c)}/{source.FullName}.git"
 		If Repository.IsValid(folder) Then
 			context.Logger.WriteLine($"Se actualiza la copia de {source.FullName} en {folder}")
 		Else
-			Dim url = $"{CloneUrl.TrimEnd("/"c)}/{source.FullName}.git"
 			context.Logger.WriteLine($"Se clona {url} en {folder}")
 			Repository.Clone(url, folder, New CloneOptions(options) With {.IsBare = True})
 		End If
 		Repo = New Repository(folder)
+		' The copy always fetches from the clone address in force now.
+		Repo.Network.Remotes.Update("origin", Sub(r) r.Url = url)
 		Commands.Fetch(Repo, "origin", {"+refs/heads/*:refs/heads/*"}, options, Nothing)
 	End Sub
 
