@@ -21,7 +21,7 @@ export AWS_ENDPOINT_URL=http://127.0.0.1:$aws_port
 export AWS_ACCESS_KEY_ID=${AWS_ACCESS_KEY_ID:-test} AWS_SECRET_ACCESS_KEY=${AWS_SECRET_ACCESS_KEY:-test}
 export AWS_REGION=${AWS_REGION:-us-east-1} AWS_DEFAULT_REGION=${AWS_DEFAULT_REGION:-us-east-1}
 export ELASTICBEANSTALK_DATA_FILE=${ELASTICBEANSTALK_DATA_FILE:-$STANDIN_DIR/elasticbeanstalk.json}
-export SQLSERVER_CONNECTION=${SQLSERVER_CONNECTION:-$STANDIN_DIR/sqlserver}
+export SQLSERVER_CONNECTION=${SQLSERVER_CONNECTION:-Server=$STANDIN_DIR/sqlserver}
 
 dotnet build "$here/GithubServer/GithubServer.vbproj" -o "$STANDIN_DIR/githubserver" -v q -nologo > "$STANDIN_DIR/githubserver.log"
 github_port=$(free_port)
