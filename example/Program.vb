@@ -38,15 +38,23 @@ Public Module Program
         Return table
     End Function
 
-    ''' <summary>Makes the named object and sets its Name=Value properties.</summary>
+    ''' <summary>Makes the named object and sets its Name=Value properties and fields.</summary>
     Public Function Create(name As String, settings As IEnumerable(Of String)) As Object
         Dim type = Find(name)
         If type Is Nothing Then Throw New ArgumentException($"No view, table function or command is named {name}.")
         Dim result = Activator.CreateInstance(type)
         For Each setting In settings
             Dim at = setting.IndexOf("="c)
-            Dim prop = type.GetProperty(setting.Substring(0, at), Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
-            prop.SetValue(result, ConvertValue(setting.Substring(at + 1), prop.PropertyType))
+            Dim key = setting.Substring(0, at), value = setting.Substring(at + 1)
+            Dim flags = Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase
+            Dim prop = type.GetProperty(key, flags), field = type.GetField(key, flags)
+            If prop IsNot Nothing Then
+                prop.SetValue(result, ConvertValue(value, prop.PropertyType))
+            ElseIf field IsNot Nothing Then
+                field.SetValue(result, ConvertValue(value, field.FieldType))
+            Else
+                Throw New ArgumentException($"{name} has no setting named {key}.")
+            End If
         Next
         Return result
     End Function

@@ -25,7 +25,7 @@ Public Class CronodoroCommit
 		MailAddress = New MailAddress(commit.Author.Email, commit.Author.Name)
 		Datetime = commit.Author.When.UtcDateTime
 		TreeSha = commit.Tree.Sha
-		Message = commit.Message
+		Message = commit.Message.TrimEnd(ControlChars.Lf)
 		Parents = String.Join(" ", commit.Parents.Select(Function(p) p.Sha))
 	End Sub
 End Class

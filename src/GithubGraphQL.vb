@@ -37,6 +37,7 @@ Partial Public MustInherit Class GithubGraphQL
                           title, 
                           number,
                           url, 
+                          closed,
                           creationDate: createdAt, 
                           updatedDate: updatedAt
                         }

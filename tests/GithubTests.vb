@@ -16,7 +16,7 @@ Public Class GithubData
         Using g = Bare(data, "alpha")
             Commit(g, "Start", "2024-01-10", "2024-01-10", "README.md", "hello")
             Commit(g, "Docs #docs", "2023-12-01", "2024-02-10", "docs/a.txt", "A text", "docs/sub/b.md", "# B")
-            g.Branches.Add("dev", g.Head.Tip)
+            g.Branches.Add("Dev", g.Head.Tip)
             Commit(g, "Fix #readme", "2024-03-10", "2024-03-10", "README.md", "hello again")
             Shas.AddRange(g.Commits.Select(Function(c) c.Sha))
         End Using
@@ -33,7 +33,7 @@ Public Class GithubData
  {'number':3,'title':'Third','user':'ana','created_at':'2023-01-01','updated_at':'2023-06-01'},
  {'number':4,'title':'Fourth','state':'closed','user':'ana','created_at':'2024-01-03','updated_at':'2024-02-01'}],'discussions':[
  {'number':1,'title':'Welcome','body':'Hi all','user':'ana','created_at':'2024-01-01','updated_at':'2024-01-02'},
- {'number':2,'title':'An idea','body':'Do it','category':'Ideas','user':'bob','created_at':'2024-02-01','updated_at':'2024-02-02'}]},
+ {'number':2,'title':'An idea','body':'Do it','category':'Ideas','closed':true,'user':'bob','created_at':'2024-02-01','updated_at':'2024-02-02'}]},
 {'owner':'ghto','name':'beta','topics':['news'],'properties':{'team':'web'}},{'owner':'ghto','name':'work'}]}", "(\d{4}-\d\d-\d\d)'", "$1T00:00:00Z'").Replace("'", """"))
         If db("tokens") Is Nothing Then db("tokens") = New JsonArray
         If Not db("tokens").AsArray.Any(Function(t) t.ToString = "standin-token") Then db("tokens").AsArray.Add("standin-token")
@@ -58,7 +58,7 @@ Public Class GithubData
             td.Add(files(i), g.ObjectDatabase.CreateBlob(New MemoryStream(Encoding.UTF8.GetBytes(files(i + 1)))), Mode.NonExecutableFile)
         Next
         Dim sig = Function(d$) New Signature("Ana", "ana@example.org", DateTimeOffset.Parse(d & "T10:00:00Z"))
-        Dim c = g.ObjectDatabase.CreateCommit(sig(authored), sig(committed), message, g.ObjectDatabase.CreateTree(td), If(tip Is Nothing, Array.Empty(Of Commit), {tip}), False)
+        Dim c = g.ObjectDatabase.CreateCommit(sig(authored), sig(committed), message & vbLf, g.ObjectDatabase.CreateTree(td), If(tip Is Nothing, Array.Empty(Of Commit), {tip}), False)
         g.Refs.Add("refs/heads/main", c.Id, True)
     End Sub
 End Class
@@ -98,7 +98,7 @@ Public Class GithubTests
 
     <Fact> Public Sub BranchesGivesEachBranchWithItsTipAndProtection()
         Dim t = Alpha("Github$Branches")
-        Assert.Equal("dev main", Col(t, "Name"))
+        Assert.Equal("Dev main", Col(t, "Name"))
         Assert.Equal($"{Shas(1)} {Shas(0)}", Col(t, "Commit"))
         Assert.Equal("False True", Col(t, "Protected"))
     End Sub
@@ -111,7 +111,7 @@ Public Class GithubTests
     Public Sub CommitsNewestFirstCutByLimitOrStoppedAtTheFirstOlderCommit(mirror As Boolean, setting$, count%)
         Dim t = Alpha("Github$Commits", $"UseMirror={mirror}", setting)
         Assert.Equal(String.Join(" ", Shas.Take(count)), Col(t, "Sha"))
-        Assert.Equal("Ana ana@example.org #readme 2024-03-10 10:00", $"{t.Rows(0)("Author")} {t.Rows(0)("Email")} {t.Rows(0)("Hashtags")} {CDate(t.Rows(0)("Date")):yyyy-MM-dd HH:mm}")
+        Assert.Equal("Ana ana@example.org #readme Fix #readme 2024-03-10 10:00", $"{t.Rows(0)("Author")} {t.Rows(0)("Email")} {t.Rows(0)("Hashtags")} {t.Rows(0)("Message")} {CDate(t.Rows(0)("Date")):yyyy-MM-dd HH:mm}")
     End Sub
 
     <Fact> Public Sub MirrorIsFetchedAgainOnLaterRuns()
@@ -142,7 +142,7 @@ Public Class GithubTests
     <InlineData(False)>
     <InlineData(True)>
     Public Sub TreeItemsGivesTheFilesOfTheTreeAtEveryLevel(mirror As Boolean)
-        Dim t = Alpha("Github$TreeItems", $"UseMirror={mirror}", "Sha=dev")
+        Dim t = Alpha("Github$TreeItems", $"UseMirror={mirror}", "Sha=Dev")
         Assert.Equal("README.md docs/a.txt docs/sub/b.md", Col(t, "Path"))
         Assert.Equal("README.md a.txt b.md|5 6 3|100644 100644 100644", $"{Col(t, "Name")}|{Col(t, "Size")}|{Col(t, "Mode")}")
     End Sub
@@ -167,7 +167,7 @@ Public Class GithubTests
 
     <Fact> Public Sub DiscussionsWithBody()
         Dim t = Alpha("Github$Discussions", "IncludeBody=True")
-        Assert.Equal("1 2|Welcome An idea|General Ideas|Hi all Do it", $"{Col(t, "Number")}|{Col(t, "Title")}|{Col(t, "CategoryName")}|{Col(t, "Body")}")
+        Assert.Equal("1 2|Welcome An idea|General Ideas|Hi all Do it|False True", $"{Col(t, "Number")}|{Col(t, "Title")}|{Col(t, "CategoryName")}|{Col(t, "Body")}|{Col(t, "IsClosed")}")
     End Sub
 
     <Theory>
@@ -255,6 +255,7 @@ Public Class GithubTests
 
     <Theory>
     <InlineData("github://ghto.alpha.main/docs/a.txt")>
+    <InlineData("github://ghto.alpha.Dev/docs/a.txt")>
     <InlineData("https://github.com/ghto/alpha/blob/main/docs/a.txt")>
     Public Sub SerializersReadGithubPathsAndBlobUrls(address$)
         Assert.Equal("A text", address.ToFileLocation.ReadAllText)

@@ -35,10 +35,10 @@ Public Class RdsTests
     End Function
 
     <Fact> Public Sub BackupAmazonRdsBacksUpMatchingDatabasesAndWritesTheLog()
-        Dim action As BackupAmazonRdsAction = Run("BACKUP AMAZON RDS", "Pattern=*s*", $"Bucket={Bucket}")
-        Dim month = $"BAKS/AMAZON RDS {action.BakDate:yyyyMM}/"
+        Run("BACKUP AMAZON RDS", "Pattern=*s*", $"Bucket={Bucket}", "BakDate=2026-11-03")
+        Dim month = "BAKS/AMAZON RDS 202611/"
         Dim keys = S3.ListObjects(Bucket, "").Keys
-        Assert.Equal({$"{month}Sales {action.BakDate:yyyy-MM-dd HH-mm-ss}.bak", "BAKS/LastLog.txt"}, {keys(0), keys(2)})
+        Assert.Equal({$"{month}Sales 2026-11-03 00-00-00.bak", "BAKS/LastLog.txt"}, {keys(0), keys(2)})
         Assert.StartsWith(month & "log ", keys(1))
         Assert.Equal("Sales", Read(keys(0)))
         Assert.Equal(Read(keys(1)), Read(keys(2)))

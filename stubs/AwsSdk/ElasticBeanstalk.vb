@@ -24,7 +24,7 @@ Namespace Amazon.ElasticBeanstalk
         End Class
 
         Private Function Load() As Account
-            If String.IsNullOrEmpty(DataFile) Then Return New Account
+            If String.IsNullOrEmpty(DataFile) OrElse Not IO.File.Exists(DataFile) Then Return New Account
             Using doc = JsonDocument.Parse(IO.File.ReadAllText(DataFile))
                 Return DirectCast(ServiceCall.Map(GetType(Account), ServiceCall.FromJson("Account", doc.RootElement)), Account)
             End Using

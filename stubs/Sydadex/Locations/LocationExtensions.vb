@@ -16,14 +16,17 @@ Namespace Sydadex.Common
             End Try
         End Function
 
-        Private Function PathArgument(path As String) As Object
+        ''' <summary>A text in one of the given protocols goes to the serializer's own path form, which keeps its case (a Uri lower-cases the host); a folder's in directory form, as a Uri's.</summary>
+        Private Function PathArgument(path As String, directory As Boolean, ParamArray pathProtocols As CustomProtocols()) As Object
+            Dim protocol = New GenericPathString(path).Protocol
+            If pathProtocols.Any(Function(p) p.ToString = protocol) Then Return New GenericPathString(If(directory AndAlso Not path.EndsWith("/"), path & "/", path))
             Dim uri As Uri = Nothing
             If Uri.TryCreate(path, UriKind.Absolute, uri) AndAlso uri.Scheme.Length > 1 Then Return uri
             Return New GenericPathString(path)
         End Function
 
         <Extension> Public Function ToFileLocation(path As String) As FileLocation
-            Return Deserialize(Of FileLocation)(PathArgument(path))
+            Return Deserialize(Of FileLocation)(PathArgument(path, False, CustomProtocols.github, CustomProtocols.s3, CustomProtocols.calendas))
         End Function
 
         <Extension> Public Function ToFileLocation(uri As Uri) As FileLocation
@@ -31,7 +34,7 @@ Namespace Sydadex.Common
         End Function
 
         <Extension> Public Function ToDirectoryLocation(path As String) As IDirectoryLocation
-            Return Deserialize(Of IDirectoryLocation)(PathArgument(path))
+            Return Deserialize(Of IDirectoryLocation)(PathArgument(path, True, CustomProtocols.github, CustomProtocols.s3))
         End Function
 
         <Extension> Public Function ToUriLocation(uri As Uri) As UriLocation
