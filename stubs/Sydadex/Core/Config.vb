@@ -140,28 +140,26 @@ Namespace Sydadex.Common
         End Property
 
         ''' <summary>The plug-ins beside the program (the assemblies that reference the engine), loaded once as the engine loads them.</summary>
-        Private Shared ReadOnly PlugIns As New Lazy(Of Boolean)(AddressOf LoadPlugIns)
-        Private Shared Function LoadPlugIns() As Boolean
+        Shared Sub New()
+            Dim engine = GetType(Statics).Assembly.GetName.Name
             For Each file In IO.Directory.GetFiles(AppContext.BaseDirectory, "*.dll")
                 Try
                     Using pe As New PortableExecutable.PEReader(IO.File.OpenRead(file))
                         If Not pe.HasMetadata Then Continue For
                         Dim md = Metadata.PEReaderExtensions.GetMetadataReader(pe)
-                        If Not md.AssemblyReferences.Any(Function(r) md.GetString(md.GetAssemblyReference(r).Name) = GetType(Statics).Assembly.GetName.Name) Then Continue For
+                        If Not md.AssemblyReferences.Any(Function(r) md.GetString(md.GetAssemblyReference(r).Name) = engine) Then Continue For
                     End Using
                     Assembly.Load(AssemblyName.GetAssemblyName(file))
                 Catch ex As Exception When TypeOf ex Is BadImageFormatException OrElse TypeOf ex Is IO.FileLoadException
                     ' A file that is no .NET assembly, or one the program cannot load, is skipped.
                 End Try
             Next
-            Return True
-        End Function
+        End Sub
 
         ''' <summary>Non-abstract classes that implement or inherit baseType, in the loaded assemblies and the plug-ins beside the program.</summary>
         Public Shared Function ConcreteTypes(baseType As Type) As IEnumerable(Of Type)
             Dim found As IEnumerable(Of Type) = Nothing
             If FoundTypes.TryGetValue(baseType, found) Then Return found
-            Dim loaded = PlugIns.Value
             found = AppDomain.CurrentDomain.GetAssemblies().SelectMany(Function(a) LoadableTypes(a)).
                 Where(Function(t) t.IsClass AndAlso Not t.IsAbstract AndAlso baseType.IsAssignableFrom(t)).ToList
             ' Kept once something is found; an empty answer is asked again, as more assemblies may load.
