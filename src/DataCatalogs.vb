@@ -224,7 +224,7 @@ Public Class GitHubDirectoryLocation
     Public Function CombineDirectory(directoryPath As String) As IDirectoryLocation Implements IDirectoryLocation.CombineDirectory
         Dim trimPath = directoryPath.TrimSlashes
         Dim combined = GetUri.CombineUrl(trimPath)
-        Return New GitHubDirectoryLocation(Me, combined.AbsolutePath)
+        Return New GitHubDirectoryLocation(Me, combined.AbsolutePath.UrlDecode)
     End Function
 
     Public Function GetFiles(pattern As String, mode As IO.SearchOption) As IEnumerable(Of FileLocation) Implements IDirectoryLocation.GetFiles

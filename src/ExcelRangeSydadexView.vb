@@ -49,6 +49,7 @@ Public Class ExcelRangeSydadexView
             For Each item In GetDictionary.Values
                 item.Dispose()
             Next
+            GetDictionary.Clear()
             Throw
         End Try
     End Function

@@ -135,7 +135,7 @@ Public Class GitHubFileLocation
         Dim headCommit = client.Git.Commit.Get(Me.RepositoryOwner, Me.RepositoryName, heads.Object.Sha).SyncResult()
 
         ' Create a new Tree, with current items in the branch
-        Dim newTree = New NewTree With {.BaseTree = headCommit.Sha}
+        Dim newTree = New NewTree With {.BaseTree = headCommit.Tree.Sha}
 
         ' Only this path changes. Every other entry is inherited from the base tree.
         newTree.AddItem(path, response)

@@ -42,7 +42,7 @@ Public Class GithubBranchesSydadexView
         Dim lista = New List(Of Dictionary(Of String, Object))
         Dim repo As GithubRepository = Repository()
 
-        For Each branch In repo.OctoBranches
+        For Each branch In repo.OctoBranches.Take(Limit)
             lista.Add(New Dictionary(Of String, Object) From {
              {"RepositoryOwner", RepositoryOwner},
              {"RepositoryName", RepositoryName},

@@ -91,29 +91,31 @@ Partial Public MustInherit Class GithubGraphQL
 
         Dim uri = GithubUrl
 
-        Dim client = New Net.Http.HttpClient
+        Using client = New Net.Http.HttpClient
 
-        ' GitHub's API rejects requests that carry no User-Agent header.
-        client.DefaultRequestHeaders.AddIfNotExists(Net.HttpRequestHeader.UserAgent, "Crono")
-        If githubToken IsNot Nothing Then
-            client.DefaultRequestHeaders.AddIfNotExists(Net.HttpRequestHeader.Authorization, String.Format("Bearer {0}", githubToken.Token).NoTranslate)
-        End If
+            ' GitHub's API rejects requests that carry no User-Agent header.
+            client.DefaultRequestHeaders.AddIfNotExists(Net.HttpRequestHeader.UserAgent, "Crono")
+            If githubToken IsNot Nothing Then
+                client.DefaultRequestHeaders.AddIfNotExists(Net.HttpRequestHeader.Authorization, String.Format("Bearer {0}", githubToken.Token).NoTranslate)
+            End If
 
-        ' The body is a JSON object with "query" and, if given, "variables". Variables is
-        ' serialized first and stored as a string value, so it travels as an escaped JSON string
-        ' rather than a nested object.
-        Dim args As New Dictionary(Of String, String) From {{"query", query}}
-        If variables IsNot Nothing Then
-            args.Add("variables", variables.JsonSerialize)
-        End If
+            ' The body is a JSON object with "query" and, if given, "variables". Variables is
+            ' serialized first and stored as a string value, so it travels as an escaped JSON string
+            ' rather than a nested object.
+            Dim args As New Dictionary(Of String, String) From {{"query", query}}
+            If variables IsNot Nothing Then
+                args.Add("variables", variables.JsonSerialize)
+            End If
 
-        Dim content = args.JsonSerialize.ToStringContent(MimeType.Json)
+            Dim content = args.JsonSerialize.ToStringContent(MimeType.Json)
 
-        Dim result = client.PostAsync(uri.ToString, content).SyncResult
-        ' The status is checked before the body is parsed.
-        result.AssertSuccessStatusCode
+            Using result = client.PostAsync(uri.ToString, content).SyncResult
+                ' The status is checked before the body is parsed.
+                result.AssertSuccessStatusCode
 
-        Return result.StringContent.ToJsonElement
+                Return result.StringContent.ToJsonElement
+            End Using
+        End Using
     End Function
 
     ''' <summary>

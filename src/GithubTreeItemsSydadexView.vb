@@ -31,7 +31,7 @@ Public Class GithubTreeItemsSydadexView
 		Dim recordCount = 0
 		Dim fullName$ = $"{RepositoryOwner}/{RepositoryName}"
 		Dim itemList As New List(Of Dictionary(Of String, Object))
-		For Each item In GetTreeItems(context)
+		For Each item In GetTreeItems(context).Take(Limit)
 			itemList.Add(New Dictionary(Of String, Object) From {
 				{"RepositoryOwner", RepositoryOwner},
 				{"RepositoryName", RepositoryName},

@@ -62,7 +62,7 @@ Public Class OperatingSystem
             result.AppendLine("SYSTEM INFO".Underlined.AddCrLf)
             result.AppendLine(String.Format("DateTime: {0}", Date.Now.ToIsoFormatWithTime))
             result.AppendLine(String.Format("Username: {0}", System.Environment.UserName))
-            result.AppendLine(String.Format("MachineName: {0}", System.Environment.UserDomainName))
+            result.AppendLine(String.Format("MachineName: {0}", System.Environment.MachineName))
             result.AppendLine(String.Format("ReleaseVersion: {0}", EntryAssembly.VersionDisplayString))
             result.AppendLine(String.Format("SO: {0}", FullName))
             result.AppendLine(String.Format(Language.Literals.FrameworkDotNetColonParameter, NetFrameworkVersion))

@@ -23,7 +23,9 @@ Public MustInherit Class RegisterKey(Of T)
     ''' missing.
     ''' </summary>
     Private Shared Function OpenKey() As RegistryKey
-        Return OpenBase.OpenSubKey(Key)
+        Using base = OpenBase()
+            Return base.OpenSubKey(Key)
+        End Using
     End Function
 
     Private Shared Function OpenBase() As RegistryKey
@@ -35,7 +37,8 @@ Public MustInherit Class RegisterKey(Of T)
     ''' </summary>
     Public Shared Sub CreateIfNotExists()
         If Not Exists Then
-            OpenBase.CreateSubKey(Key)
+            Using base = OpenBase(), created = base.CreateSubKey(Key)
+            End Using
         End If
     End Sub
 
@@ -92,7 +95,9 @@ Public MustInherit Class RegisterKey(Of T)
     End Property
 
     Public Shared Sub Delete()
-        OpenBase.DeleteSubKey(Key)
+        Using base = OpenBase()
+            base.DeleteSubKey(Key)
+        End Using
     End Sub
 
     ''' <summary>
@@ -161,7 +166,10 @@ Public MustInherit Class RegisterKey(Of T)
         Dim oldValue = GetStringValue(name)
 
         If oldValue <> newValue Then
-            OpenKey.SetValue(name, newValue)
+            ' The key is opened writable in the 64-bit view, and created there when missing.
+            Using base = OpenBase(), subkey = base.CreateSubKey(Key)
+                subkey.SetValue(name, newValue)
+            End Using
         End If
 
         Seed.Change()

@@ -21,7 +21,7 @@ Public Class GithubData
             Shas.AddRange(g.Commits.Select(Function(c) c.Sha))
         End Using
         Using g = Bare(data, "work")
-            Commit(g, "Start", "2024-01-10", "2024-01-10", "top.txt", "Top", "d/x.txt", "X", "d/y.md", "Y", "d/e/z.txt", "Z", "one/only.txt", "O", "two/p.txt", "P", "two/q.txt", "Q")
+            Commit(g, "Start", "2024-01-10", "2024-01-10", "top.txt", "Top", "d/x.txt", "X", "d/y.md", "Y", "d/e/z.txt", "Z", "one/only.txt", "O", "two/p.txt", "P", "two/q.txt", "Q", "s p/k.txt", "K")
         End Using
         Dim file = Path.Combine(data, "github.json")
         Dim db = If(IO.File.Exists(file), JsonNode.Parse(IO.File.ReadAllText(file)), New JsonObject)
@@ -101,6 +101,7 @@ Public Class GithubTests
         Assert.Equal("Dev main", Col(t, "Name"))
         Assert.Equal($"{Shas(1)} {Shas(0)}", Col(t, "Commit"))
         Assert.Equal("False True", Col(t, "Protected"))
+        Assert.Equal("Dev", Col(Alpha("Github$Branches", "Limit=1"), "Name"))
     End Sub
 
     <Theory>
@@ -145,6 +146,7 @@ Public Class GithubTests
         Dim t = Alpha("Github$TreeItems", $"UseMirror={mirror}", "Sha=Dev")
         Assert.Equal("README.md docs/a.txt docs/sub/b.md", Col(t, "Path"))
         Assert.Equal("README.md a.txt b.md|5 6 3|100644 100644 100644", $"{Col(t, "Name")}|{Col(t, "Size")}|{Col(t, "Mode")}")
+        Assert.Equal("README.md docs/a.txt", Col(Alpha("Github$TreeItems", $"UseMirror={mirror}", "Sha=Dev", "Limit=2"), "Path"))
     End Sub
 
     <Theory>
@@ -238,6 +240,8 @@ Public Class GithubTests
         Assert.Equal("d/e/ d/e/z.txt d/x.txt d/y.md", String.Join(" ", d.GetAllPaths))
         Assert.Equal("Y", d.CombineFile("y.md").ReadAllText)
         Assert.Equal("github://ghto.work.main/d/e/z.txt", d.CombineDirectory("e").GetFiles("*", SearchOption.TopDirectoryOnly).Single.Localizator)
+        Dim spaced = Dir("").CombineDirectory("s p")
+        Assert.Equal("s p|K", $"{spaced.DirectoryName}|{spaced.GetFiles("*", SearchOption.TopDirectoryOnly).Single.ReadAllText}")
         Assert.True(d.Exists)
         Assert.False(Dir("nope/").Exists)
         Dim parent = DirectCast(d.CombineDirectory("e").ParentDirectory.ParentDirectory, GitHubDirectoryLocation)

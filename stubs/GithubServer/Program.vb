@@ -113,7 +113,7 @@ Public Module Server
                 Case "git/trees"
                     Return TreeJ(u, Find(Of Tree)(g, tail & "^{tree}"), q("recursive") IsNot Nothing)
                 Case "git/trees POST"
-                    Dim td = If(input("base_tree") Is Nothing, New TreeDefinition, TreeDefinition.From(Find(Of Tree)(g, Str(input, "base_tree") & "^{tree}")))
+                    Dim td = If(input("base_tree") Is Nothing, New TreeDefinition, TreeDefinition.From(Find(Of Tree)(g, Str(input, "base_tree"))))
                     For Each item In input("tree").AsArray
                         td.Add(Str(item, "path"), Find(Of Blob)(g, Str(item, "sha")), CType(Convert.ToInt32(If(Str(item, "mode"), "100644"), 8), Mode))
                     Next
