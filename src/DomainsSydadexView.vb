@@ -7,8 +7,8 @@ Public Class DomainsSydadexView : Inherits AwsSydadexView(Of DomainSummary)
 	Public Overrides Sub FillRows(context As ISharedContext)
 		' One row per DomainSummary, so Expiry and the lock flags come from the summary list
 		' alone.
-		For Each Est In Client.Route53DomainsClient.ListDomains()
-			AddRow(Est)
+		For Each domain In Client.Route53DomainsClient.ListDomains()
+			AddRow(domain)
 		Next
 	End Sub
 

@@ -6,7 +6,7 @@ Imports Sydadex
 Imports Sydadex.Common
 Imports Sydadex.Sql
 
-Partial Public MustInherit Class GithubGraphql
+Partial Public MustInherit Class GithubGraphQL
 	Partial Public Class Variables
 		Public Property ProjectId As String
 		Public Property Login As String

@@ -83,7 +83,7 @@ Partial Public MustInherit Class GithubGraphQL
     ''' When no token is passed, Config.GitHubToken is used. If that is also Nothing, the request
     ''' goes out without an Authorization header. The call blocks until the response arrives.
     ''' </summary>
-    Public Shared Function GithubGhaphQL(query As String,
+    Public Shared Function GithubGraphQL(query As String,
         Optional githubToken As GitHubToken = Nothing,
         Optional variables As Variables = Nothing) As JsonElement
 
@@ -152,7 +152,7 @@ Partial Public MustInherit Class GithubGraphQL
 
         ' The HTTP call runs at once. The wrapping Select is lazy, so each enumeration builds new
         ' GithubDiscussion objects.
-        Return GithubGhaphQL(DiscussionsGraphQL, githubToken, variables).JsonPath("data.repository.discussions.nodes[*]") _
+        Return GithubGraphQL(DiscussionsGraphQL, githubToken, variables).JsonPath("data.repository.discussions.nodes[*]") _
             .Select(Function(d) New GithubDiscussion(d))
     End Function
 
@@ -164,7 +164,7 @@ Partial Public MustInherit Class GithubGraphQL
 
         Dim variables As New Variables With {.Owner = owner, .Repo = repoName}
 
-        Return GithubGhaphQL(IssuesGraphQL, githubToken, variables).JsonPath("data.repository.issues.nodes[*]") _
+        Return GithubGraphQL(IssuesGraphQL, githubToken, variables).JsonPath("data.repository.issues.nodes[*]") _
             .Select(Function(d) New GithubDiscussion(d))
     End Function
 
@@ -172,7 +172,7 @@ Partial Public MustInherit Class GithubGraphQL
     ''' GetProperty throws KeyNotFoundException when the response has no "data" member.
     ''' </summary>
     Public Shared Function ExecuteQuery(query As String, githubToken As GitHubToken, variables As Variables) As JsonElement
-        Return GithubGhaphQL(query, githubToken, variables).GetProperty("data")
+        Return GithubGraphQL(query, githubToken, variables).GetProperty("data")
     End Function
 
 #Region "Utils"

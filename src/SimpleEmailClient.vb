@@ -32,7 +32,7 @@ Public Class SimpleEmailClient
     ''' Builds a full MIME message so attachments travel with it. Blocks until SES answers, so
     ''' failures surface here, wrapped by Wait.
     ''' </summary>
-    Public Sub SendRawEmail(mailMessage As MailMessage, fromAddress As MailAddress, Optional replayAddress As MailAddress = Nothing)
+    Public Sub SendRawEmail(mailMessage As MailMessage, fromAddress As MailAddress, Optional replyAddress As MailAddress = Nothing)
         Dim message As New MimeMessage
         Dim builder As New BodyBuilder()
 
@@ -50,8 +50,8 @@ Public Class SimpleEmailClient
         message.Subject = mailMessage.Subject
         ' Reply-To falls back to the sender and is left out only when both addresses are missing
         ' or empty.
-        Dim replayAddressToUse As String = (replayAddress?.Address).IfIsNull(fromAddress?.Address)
-        If replayAddressToUse.IsNotNullOrEmpty Then message.ReplyTo.Add(New MailboxAddress(Nothing, replayAddressToUse))
+        Dim replyAddressToUse As String = (replyAddress?.Address).IfIsNull(fromAddress?.Address)
+        If replyAddressToUse.IsNotNullOrEmpty Then message.ReplyTo.Add(New MailboxAddress(Nothing, replyAddressToUse))
 
         For Each a As Attachment In mailMessage.Attachments.EmptyIfNull()
             builder.Attachments.Add(a.Name, a.ContentStream)

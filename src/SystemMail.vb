@@ -13,7 +13,7 @@ Public Class SystemMail
     Public Sub New()
     End Sub
 
-    Private Const SesActionKey As String = "YOUR_SES_ACCESS_KEY"
+    Private Const SesAccessKey As String = "YOUR_SES_ACCESS_KEY"
     Private Const SesSecretKey As String = "YOUR_SES_SECRET_KEY"
     Private Const Subdomain As String = "system.crono.example"
 
@@ -21,7 +21,7 @@ Public Class SystemMail
     ''' Used whenever SendEmail receives no key. It is shared and settable, so a change affects
     ''' every later send.
     ''' </summary>
-    Public Shared Property AmazonKey As New AmazonKey With {.AccessKey = SesActionKey, .SecretKey = SesSecretKey}
+    Public Shared Property AmazonKey As New AmazonKey With {.AccessKey = SesAccessKey, .SecretKey = SesSecretKey}
 
     ''' <summary>
     ''' Reply-To is the first ReplyTo entry, else From, else the default address. The sender is
