@@ -17,7 +17,6 @@ Public Class CloudFrontClient
     Function ListDistributions() As IEnumerable(Of Amazon.CloudFront.Model.DistributionSummary)
         Dim req As New Amazon.CloudFront.Model.ListDistributionsRequest
         Dim resp As Amazon.CloudFront.Model.ListDistributionsResponse = Client.ListDistributionsAsync(req).SyncResult
-        Dim ret = resp.DistributionList.Items
-        Return ret
+        Return resp.DistributionList.Items
     End Function
 End Class

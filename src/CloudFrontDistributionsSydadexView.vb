@@ -9,8 +9,7 @@ Imports Sydadex.Sql
 Public Class CloudFrontDistributionsSydadexView : Inherits AwsSydadexView(Of DistributionSummary)
 
 	Public Overrides Sub FillRows(context As ISharedContext)
-		Dim Distributions = Client.CloudFront.ListDistributions()
-		AddRows(Distributions)
+		AddRows(Client.CloudFront.ListDistributions())
 	End Sub
 
 	Public Overrides ReadOnly Property PropertyNames As IEnumerable(Of String)

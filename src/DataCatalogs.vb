@@ -98,7 +98,6 @@ Public Class ExcelDisplay
     Public Property Name As String
 
     Public Overrides Function GetContent() As XElement
-        Dim dt = Me.DataTable
         Dim result As New XElement("div")
         Dim button As New XElement("a")
         button.Add(New XElement("i", New XAttribute("class", "mdi mdi-file-excel"), ""))

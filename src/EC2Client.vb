@@ -21,30 +21,26 @@ Public Class EC2Client
     Function DescribeTags() As List(Of Amazon.EC2.Model.TagDescription)
         Dim request As New Amazon.EC2.Model.DescribeTagsRequest
         Dim resp = Client.DescribeTagsAsync(request).SyncResult
-        Dim ret = resp.Tags.EmptyIfNull.ToList
-        Return ret
+        Return resp.Tags.EmptyIfNull.ToList
     End Function
 
 
     Function DescribeVpcs() As List(Of Amazon.EC2.Model.Vpc)
         Dim request As New Amazon.EC2.Model.DescribeVpcsRequest
         Dim resp = Client.DescribeVpcsAsync(request).SyncResult
-        Dim ret = resp.Vpcs.EmptyIfNull.ToList
-        Return ret
+        Return resp.Vpcs.EmptyIfNull.ToList
     End Function
 
     Function DescribeSecurityGroups() As List(Of Amazon.EC2.Model.SecurityGroup)
         Dim request As New Amazon.EC2.Model.DescribeSecurityGroupsRequest
         Dim resp = Client.DescribeSecurityGroupsAsync(request).SyncResult
-        Dim ret = resp.SecurityGroups.EmptyIfNull.ToList
-        Return ret
+        Return resp.SecurityGroups.EmptyIfNull.ToList
     End Function
 
     Function DescribeRegions() As List(Of Amazon.EC2.Model.Region)
         Dim request As New Amazon.EC2.Model.DescribeRegionsRequest
         Dim resp = Client.DescribeRegionsAsync(request).SyncResult
-        Dim ret = resp.Regions.EmptyIfNull.ToList
-        Return ret
+        Return resp.Regions.EmptyIfNull.ToList
     End Function
 
     ''' <summary>

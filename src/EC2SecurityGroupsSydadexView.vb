@@ -5,8 +5,7 @@ Imports Sydadex.Sql
 Public Class EC2SecurityGroupsSydadexView : Inherits AwsSydadexView(Of SecurityGroup)
 
 	Public Overrides Sub FillRows(context As ISharedContext)
-		Dim Items = Client.EC2.DescribeSecurityGroups.ToList
-		AddRows(Items)
+		AddRows(Client.EC2.DescribeSecurityGroups)
 	End Sub
 
 	Public Overrides ReadOnly Property PropertyNames As IEnumerable(Of String)

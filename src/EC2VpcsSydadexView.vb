@@ -5,8 +5,7 @@ Imports Sydadex.Sql
 Public Class EC2VpcsSydadexView : Inherits AwsSydadexView(Of Vpc)
 
 	Public Overrides Sub FillRows(context As ISharedContext)
-		Dim Items = Client.EC2.DescribeVpcs
-		AddRows(Items)
+		AddRows(Client.EC2.DescribeVpcs)
 	End Sub
 
 	Public Overrides ReadOnly Property PropertyNames As IEnumerable(Of String)

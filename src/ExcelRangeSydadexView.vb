@@ -57,8 +57,7 @@ Public Class ExcelRangeSydadexView
     Public Overrides Function IndividualTable(ByVal context As ISharedContext) As DataTable
         If Location.NullIfEmpty Is Nothing Then Throw New NullReferenceException("Location")
 
-        Dim resultTable As DataTable = GetOwnTable(context)
-        Return resultTable
+        Return GetOwnTable(context)
     End Function
 
     Public Function GetOwnTable(ByVal context As ISharedContext) As DataTable

@@ -89,8 +89,6 @@ Partial Public MustInherit Class GithubGraphQL
 
         githubToken = githubToken.IfIsNull(Function() CType(Config.GitHubToken, GitHubToken))
 
-        Dim uri = GithubUrl
-
         Using client = New Net.Http.HttpClient
 
             ' GitHub's API rejects requests that carry no User-Agent header.
@@ -109,7 +107,7 @@ Partial Public MustInherit Class GithubGraphQL
 
             Dim content = args.JsonSerialize.ToStringContent(MimeType.Json)
 
-            Using result = client.PostAsync(uri.ToString, content).SyncResult
+            Using result = client.PostAsync(GithubUrl.ToString, content).SyncResult
                 ' The status is checked before the body is parsed.
                 result.AssertSuccessStatusCode
 

@@ -8,7 +8,6 @@ Public Class GithubRateLimitSydadexView
 	End Sub
 
 	Public Overrides Function Table(context As ISharedContext) As DataTable
-		Dim httpOptions As New HttpClientOptions
 		Dim location As UriLocation = New Uri(GitHubToken.ApiUrl, "rate_limit").ToFileLocation
 		Dim token = Config.GitHubToken.Token
 		' The Authorization header is set only when a token exists; otherwise the request goes out

@@ -7,8 +7,7 @@ Public Class IAMAccessKeysSydadexView : Inherits AwsSydadexView(Of AccessKeyMeta
 	Public Overrides Sub FillRows(context As ISharedContext)
 		' Only key metadata is listed, and with no PropertyNames override the base columns
 		' apply.
-		Dim usuarios = Client.IdentityManagement.ListAccessKeys
-		AddRows(usuarios)
+		AddRows(Client.IdentityManagement.ListAccessKeys)
 	End Sub
 
 End Class

@@ -6,8 +6,7 @@ Public Class IAMRolesSydadexView : Inherits AwsSydadexView(Of Role)
 
 	Public Overrides Sub FillRows(context As ISharedContext)
 		' One row per role. The attached policies are in Aws$AttachedRolePolicies.
-		Dim Items = Client.IdentityManagement.ListRoles
-		AddRows(Items)
+		AddRows(Client.IdentityManagement.ListRoles)
 	End Sub
 
 End Class

@@ -6,8 +6,7 @@ Public Class IAMUsersSydadexView : Inherits AwsSydadexView(Of User)
 
 	Public Overrides Sub FillRows(context As ISharedContext)
 		' One row per IAM user, using the base class columns.
-		Dim usuarios = Client.IdentityManagement.ListUsers
-		AddRows(usuarios)
+		AddRows(Client.IdentityManagement.ListUsers)
 	End Sub
 
 End Class

@@ -12,8 +12,7 @@ Public Class MicrosoftWindowsNTCurrentVersionRegistryKey
 
     Public Shared ReadOnly Property ProductName As String
         Get
-            Dim result = GetValue()
-            Return result
+            Return GetValue()
         End Get
     End Property
 

@@ -49,8 +49,7 @@ Public Class OperatingSystem
     ''' </summary>
     Public ReadOnly Property IsCompatible As Boolean Implements IOperatingSystem.IsCompatible
         Get
-            Dim result = NetFrameworkRegistryKey.Release >= 394254
-            Return result
+            Return NetFrameworkRegistryKey.Release >= 394254
         End Get
     End Property
 

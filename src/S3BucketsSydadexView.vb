@@ -9,8 +9,7 @@ Public Class S3BucketsSydadexView
     ''' Lists every bucket the configured S3 client can see.
     ''' </summary>
     Public Overrides Sub FillRows(ByVal context As ISharedContext)
-        Dim buckets As IEnumerable(Of S3Bucket) = Client.S3.ListBuckets()
-        AddRows(buckets)
+        AddRows(Client.S3.ListBuckets())
     End Sub
 
     ''' <summary>

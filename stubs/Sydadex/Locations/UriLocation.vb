@@ -4,9 +4,6 @@ Imports System.Net.Http
 
 Namespace Sydadex.Common
 
-    Public Class HttpClientOptions
-    End Class
-
     Public Class UriLocation : Inherits FileLocation : Implements IDirectoryLocation
 
         Private Shared ReadOnly Client As New HttpClient
