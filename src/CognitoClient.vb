@@ -44,8 +44,7 @@ Public Class CognitoClient
         Dim resp = Me.AdminGetUser(userPool.UserPoolId, username)
         ' A Nothing response yields Nothing. SingleOrDefault gives Nothing when there is no
         ' "email" attribute and throws if there is more than one.
-        Dim email = resp?.UserAttributes.EmptyIfNull.Where(Function(att) att.Name = "email").Select(Function(att) att.Value).SingleOrDefault
-        Return email
+        Return resp?.UserAttributes.EmptyIfNull.Where(Function(att) att.Name = "email").Select(Function(att) att.Value).SingleOrDefault
     End Function
 
 End Class

@@ -25,7 +25,6 @@ Public Class RdsDatabaseBackup
     End Sub
 
     Function SydadexSql() As String
-        Dim fn = DatabaseName.ToValidFilenameWithDate(Action.BakDate, "bak")
         Dim Params = {GetParam("source_db_name", DatabaseName),
                       GetParam("s3_arn_to_backup_to", Arn),
                       GetParam("overwrite_S3_backup_file", True)}
@@ -42,17 +41,16 @@ Public Class RdsDatabaseBackup
     Private Sub WaitTask(ByVal taskid As Integer)
         Dim ptaskid = GetParam("task_id", taskid)
         Dim sql = $"exec msdb.dbo.rds_task_status {ptaskid};".NoTranslate
-        Dim starttime = Date.Now
         Dim linesRead As Integer = 0
         Dim status As String
         Dim info As String
         Do
             ' Pauses before every status query, including the first one.
-            CurrentDomain.Sleep(5)
+            CurrentProcess.Sleep(5)
             Dim dt = Action.Connection.ExecuteQuery(sql)
             status = dt.DataRows.Single.GetItem(Of String)("lifecycle")
             info = dt.DataRows.Single.GetItem(Of String)("task_info")
-            For Each line In info.Lineas.Skip(linesRead)
+            For Each line In info.Lines.Skip(linesRead)
                 Action.Logger.WriteLine(line)
             Next
             linesRead = info.LinesCount
