@@ -28,7 +28,7 @@ Public Class GithubBranchesSydadexView
     ''' The DirectCast throws if the configured token is of another type.
     ''' </summary>
     Protected Function GithubToken() As GitHubToken
-        Return DirectCast(Config.Common.GitHubToken, GitHubToken)
+        Return DirectCast(Config.GitHubToken, GitHubToken)
     End Function
 
     ''' <summary>

@@ -20,8 +20,6 @@ Namespace Sydadex.Common
 
     Public Class Config
 
-        Public Shared ReadOnly Property Common As New Config
-
         Private Shared _GitHubToken As IGitHubToken
 
         ''' <summary>When not set, made from GITHUB_TOKEN with the loaded type that implements IGitHubToken through New(String).</summary>
